@@ -1,5 +1,3 @@
-Imports Renbeto.BrireTro.Attributes
-
 ''' <summary>
 ''' ユーザーがコントロールに入力または貼り付けできる文字の種類です。
 ''' Custom、Han、Zen以外はTextAttributeの正規表現で入力を制御します。
@@ -12,15 +10,15 @@ Public Enum InputModeType
     ''' <summary>全角文字のみ</summary>
     Zen
     ''' <summary>半角数字</summary>
-    <Text("[0-9]")> HanNumeric
+    <Attributes.Text("[0-9]")> HanNumeric
     ''' <summary>半角カナ</summary>
-    <Text("[ｦ-ﾟ]")> HanKana
+    <Attributes.Text("[ｦ-ﾟ]")> HanKana
     ''' <summary>半角和文記号＋半角カナ</summary>
-    <Text("[｡-ﾟ]")> HanKanaSymbol
+    <Attributes.Text("[｡-ﾟ]")> HanKanaSymbol
     ''' <summary>全角カナ</summary>
-    <Text("[ァ-ヴー]")> ZenKana
+    <Attributes.Text("[ァ-ヴー]")> ZenKana
     ''' <summary>ひらがな</summary>
-    <Text("[ぁ-ん]")> ZenHiragana
+    <Attributes.Text("[ぁ-ん]")> ZenHiragana
     ''' <summary>ひらがな+全角カナ</summary>
-    <Text("[ぁ-ヴー]")> ZenHiraganaKana
+    <Attributes.Text("[ぁ-ヴー]")> ZenHiraganaKana
 End Enum
