@@ -161,8 +161,8 @@ Public Class CustomComboBox
         Private _parentComboBox As CustomComboBox
 
         ''' <summary>
-        ''' Hooks the edit box inside the combo so pastes can be filtered. The handle is released
-        ''' when the combo's handle is destroyed.
+        ''' Hooks the edit box inside the combo so pastes can be filtered. The handle is released,
+        ''' and this hook unsubscribed, when the combo's handle is destroyed.
         ''' </summary>
         Public Sub New(ByVal parentComboBox As CustomComboBox)
             _parentComboBox = parentComboBox
@@ -173,6 +173,7 @@ Public Class CustomComboBox
         Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
             ' 親のウィンドウハンドルが無効になったのでハンドルを開放
             Me.ReleaseHandle()
+            RemoveHandler _parentComboBox.HandleDestroyed, AddressOf OnHandleDestroyed
         End Sub
 
         ' 子のウィンドウはこのプロシージャを介してすべてのウィンドウ メッセージを受け取ります

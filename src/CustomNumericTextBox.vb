@@ -279,8 +279,9 @@ Public Class CustomNumericTextBox
             Me.Text = value.ToString
         End Set
         Get
-            'デフォルト値が設定されていない場合、強制的に0を設定する。
-            If Me.Text = String.Empty Then
+            'デフォルト値が設定されていない場合や、数値でない場合（"-" だけなど）、強制的に0を設定する。
+            Dim chkDcm As Decimal
+            If Decimal.TryParse(Me.Text, chkDcm) = False Then
                 Me.Text = "0"
             End If
             Return CDec(Me.Text)
@@ -393,7 +394,7 @@ Public Class CustomNumericTextBox
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
         'Enterキーが押された時に音が鳴るのを回避するために破棄する。
-        If _IsEnterToNextControl = True AndAlso e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Return) Then
+        If _IsEnterToNextControl = True AndAlso Me.Multiline = False AndAlso e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Return) Then
             e.Handled = True
         End If
 

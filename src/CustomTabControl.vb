@@ -27,7 +27,8 @@ Public Class CustomTabControl
 #End Region
 
     Protected Overrides Sub OnControlAdded(ByVal e As System.Windows.Forms.ControlEventArgs)
-        ' Every control added gets the Paint handler, including a page reinserted by PageShow.
+        ' Every control added gets the Paint handler once, including a page reinserted by PageShow.
+        RemoveHandler e.Control.Paint, AddressOf TabPage_Paint
         AddHandler e.Control.Paint, AddressOf TabPage_Paint
         MyBase.OnControlAdded(e)
     End Sub
@@ -85,15 +86,16 @@ Public Class CustomTabControl
         End If
 
         'ページを表示する
-        Dim index As Integer = Me._hidePages.Item(page)
+        Dim position As Integer = Me._hidePages.Item(page)
+        Dim index As Integer = position
         Me._hidePages.Remove(page)
 
         'ページが表示した後、非表示ページのインデックスを１つ前にシフト
         For Each hidePage As TabPage In Me._hidePages.Keys
-            ' Converts the full-order position back to a visible index: with B at 1 and C at 2
-            ' hidden from A,B,C,D, showing C gives 2 minus 1 = 1, so C returns between A and
-            ' D.
-            If Me._hidePages.Item(hidePage) <= index Then
+            ' Converts the full-order position back to a visible index by counting the hidden
+            ' pages before it: with B at 1 and C at 2 hidden from A,B,C,D, showing C gives 2
+            ' minus 1 = 1, so C returns between A and D.
+            If Me._hidePages.Item(hidePage) < position Then
                 index -= 1
             End If
         Next
@@ -121,9 +123,10 @@ Public Class CustomTabControl
         Me.TabPages.Remove(page)
 
         'ページが非表示された後、表示ページのインデックスを１つ後ろにシフト
-        For Each hidePage As TabPage In Me._hidePages.Keys
-            ' Converts the visible index into a full-order position: with B (1) already
-            ' hidden, hiding C at visible index 1 stores 2, its place in A,B,C,D.
+        For Each hidePage As TabPage In Me._hidePages.Keys.OrderBy(Function(hidden) Me._hidePages.Item(hidden))
+            ' Converts the visible index into a full-order position, hidden pages taken in
+            ' ascending position: with B (1) already hidden, hiding C at visible index 1 stores
+            ' 2, its place in A,B,C,D.
             If Me._hidePages.Item(hidePage) <= hideIndex Then
                 hideIndex += 1
             End If
@@ -138,8 +141,9 @@ Public Class CustomTabControl
         ' Fills only pages whose BackColor is Transparent; other pages paint their own
         ' background.
         If CType(sender, Windows.Forms.TabPage).BackColor = Color.Transparent Then
-            Dim b As New SolidBrush(Me._BackColor)
-            e.Graphics.FillRectangle(b, e.ClipRectangle)
+            Using b As New SolidBrush(Me._BackColor)
+                e.Graphics.FillRectangle(b, e.ClipRectangle)
+            End Using
         End If
     End Sub
 

@@ -197,7 +197,7 @@ Public Class CustomTextBox
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         'Enterキーが押された時に音が鳴るのを回避するために破棄する。
-        If _IsEnterToNextControl = True AndAlso e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Return) Then
+        If _IsEnterToNextControl = True AndAlso Me.Multiline = False AndAlso e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Return) Then
             e.Handled = True
         End If
 
