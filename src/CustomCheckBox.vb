@@ -16,7 +16,7 @@ Public Class CustomCheckBox
         _license = System.ComponentModel.LicenseManager.Validate(GetType(CustomCheckBox), Me)
 
     End Sub
-    Private Sub CustomButton_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub CustomCheckBox_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         If Not _license Is Nothing Then
             _license.Dispose()
             _license = Nothing

@@ -18,7 +18,7 @@ Public Class CustomComboBox
         _license = System.ComponentModel.LicenseManager.Validate(GetType(CustomComboBox), Me)
 
     End Sub
-    Private Sub CustomButton_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub CustomComboBox_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         If Not _license Is Nothing Then
             _license.Dispose()
             _license = Nothing

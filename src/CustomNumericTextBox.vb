@@ -31,7 +31,7 @@ Public Class CustomNumericTextBox
 
 #Region "Dispose"
 
-    Private Sub CustomButton_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+    Private Sub CustomNumericTextBox_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         ' The license is released once and then cleared, so a second Disposed event does
         ' nothing.
         If Me._license IsNot Nothing Then

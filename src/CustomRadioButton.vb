@@ -20,7 +20,7 @@ Public Class CustomRadioButton
 
     End Sub
 
-    Private Sub CustomButton_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+    Private Sub CustomRadioButton_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         If Me._license IsNot Nothing Then
             Me._license.Dispose()
             Me._license = Nothing

@@ -17,7 +17,7 @@ Public Class CustomTabControl
 
 #Region "Dispose"
 
-    Private Sub CustomButton_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+    Private Sub CustomTabControl_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         If Me._license IsNot Nothing Then
             Me._license.Dispose()
             Me._license = Nothing
