@@ -180,7 +180,7 @@ Public Class CustomComboBox
         <Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
         Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
             Select Case m.Msg
-                Case W_PASTE
+                Case WM_PASTE
                     _parentComboBox.onPaste(New EventArgs())
                     ' Msg 0 marks the paste as consumed, so the default paste never inserts
                     ' unfiltered text.
@@ -212,7 +212,7 @@ Public Class CustomComboBox
     End Function
 
 
-    Private Const W_PASTE As Integer = 770
+    Private Const WM_PASTE As Integer = 770
 
 
     Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)

@@ -317,7 +317,7 @@ Public Class CustomNumericTextBox
     ''' <summary>
     ''' 0x302 is the Win32 WM_PASTE message.
     ''' </summary>
-    Private Const W_PASTE As Integer = &H302
+    Private Const WM_PASTE As Integer = &H302
 
 #End Region
 
@@ -361,7 +361,7 @@ Public Class CustomNumericTextBox
         Select Case m.Msg
             ' Paste is done by onPaste alone; the base WndProc is skipped for this message, so
             ' the default handler never inserts the unfiltered clipboard text.
-            Case W_PASTE
+            Case WM_PASTE
                 Me.onPaste(New EventArgs())
                 isNeedCallBase = True
         End Select

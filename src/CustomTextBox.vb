@@ -110,7 +110,7 @@ Public Class CustomTextBox
     ''' <summary>
     ''' 0x302 is the Win32 WM_PASTE message.
     ''' </summary>
-    Private Const W_PASTE As Integer = &H302
+    Private Const WM_PASTE As Integer = &H302
 
 
 #End Region
@@ -164,7 +164,7 @@ Public Class CustomTextBox
         Dim isNeedCallBase As Boolean = False
 
         Select Case m.Msg
-            Case W_PASTE
+            Case WM_PASTE
                 Me.onPaste(New EventArgs())
                 ' Paste is done by onPaste alone; the base WndProc is skipped for this
                 ' message, so the default handler never inserts the unfiltered clipboard text.
