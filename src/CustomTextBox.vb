@@ -161,17 +161,17 @@ Public Class CustomTextBox
 #End Region
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        Dim isNeedCallBase As Boolean = False
+        Dim isPasteHandled As Boolean = False
 
         Select Case m.Msg
             Case WM_PASTE
                 Me.onPaste(New EventArgs())
                 ' Paste is done by onPaste alone; the base WndProc is skipped for this
                 ' message, so the default handler never inserts the unfiltered clipboard text.
-                isNeedCallBase = True
+                isPasteHandled = True
         End Select
 
-        If isNeedCallBase = False Then
+        If isPasteHandled = False Then
             MyBase.WndProc(m)
         End If
 
