@@ -223,7 +223,6 @@ Public Class CustomNumericTextBox
     Public Property MinusForeColor() As Color
         Set(ByVal value As Color)
             Me._MinusForeColor = value
-            Dim wkText As String = Me.Text
             Me.FormatText()
         End Set
         Get
